@@ -97,12 +97,12 @@ Public Class Form2Tests
                   End Function, 1.3)
         For i = 0 To cases.Length - 1
             forms(i).Dispose()
+            Dim status = cases(i).Item2
             If cases(i).Item3 Then
-                Dim status = cases(i).Item2
                 Assert.True(texts(i).Where(Function(text) text.StartsWith(status & ".")).Count() >= 2, String.Join(" | ", texts(i)))
                 Assert.All(texts(i), Sub(text) Assert.Matches($"^{status}\.*$", text))
             Else
-                Assert.Equal({cases(i).Item2}, texts(i))
+                Assert.Equal({status}, texts(i))
             End If
         Next
     End Sub
