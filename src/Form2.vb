@@ -170,7 +170,7 @@ Public Class Form2
                 dotCount = (dotCount + 1) Mod 4
 
                 ' Remove existing dots first
-                Dim baseText = lblStatus.Text.TrimEnd("."c).TrimEnd("."c).TrimEnd("."c)
+                Dim baseText = lblStatus.Text.TrimEnd("."c)
                 lblStatus.Text = baseText & New String("."c, dotCount + 1)
             End If
         End If
