@@ -165,7 +165,7 @@ Public Class Form2
 
         ' Only animate during active phases
         If targetPercentage < 100 And targetPercentage > 0 Then
-            If targetPercentage < 100 AndAlso (lblStatus.Text.Contains("Downloading") Or lblStatus.Text.Contains("Extracting")) Then
+            If lblStatus.Text.Contains("Downloading") Or lblStatus.Text.Contains("Extracting") Then
                 ' Gently animate the dots to show activity
                 dotCount = (dotCount + 1) Mod 4
 
