@@ -111,9 +111,8 @@ Public Class Form2Tests
     Public Sub CompleteShowsOutcomeStopsTheBarAndClosesAfterThreeSeconds()
         Dim success As New Form2(), failure As New Form2()
         For Each form In {success, failure}
-            Dim installing = form
-            installing.Show()
-            FromWorker(Sub() installing.UpdateProgress(80, "name", "WebClient", "Downloading name", 1, 2))
+            form.Show()
+            FromWorker(Sub() form.UpdateProgress(80, "name", "WebClient", "Downloading name", 1, 2))
         Next
         PumpUntil(Function() False, 0.2)
         Dim closing = Stopwatch.StartNew()
